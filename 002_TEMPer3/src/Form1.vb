@@ -1,0 +1,25 @@
+Public Class Form1
+
+  
+    ''' <summary>
+    ''' Bound to Button2, the read button, despite its name.
+    ''' </summary>
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+
+    End Sub
+    Dim WenDu As TEMPerDLL.Class1
+    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        WenDu = New TEMPerDLL.Class1
+        WenDu.checkTEMPer(0, "R")
+
+    End Sub
+
+    Private Sub GroupBox2_Enter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GroupBox2.Enter
+
+    End Sub
+    Dim checkTEMP As TEMPerDLL.Class1
+    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
+        ' Uses the instance made in Form1_Load, so Load must run first.
+        WenDu.checkTEMPer(NumericUpDown1.Value, "R")
+    End Sub
+End Class
