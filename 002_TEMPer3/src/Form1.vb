@@ -7,9 +7,9 @@ Public Class Form1
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
 
     End Sub
-    Dim WenDu As TEMPerDLL.Class1
+    Dim WenDu As TemperatureSensor
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        WenDu = New TEMPerDLL.Class1
+        WenDu = New TemperatureSensor
         WenDu.checkTEMPer(0, "R")
 
     End Sub
@@ -17,7 +17,7 @@ Public Class Form1
     Private Sub GroupBox2_Enter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GroupBox2.Enter
 
     End Sub
-    Dim checkTEMP As TEMPerDLL.Class1
+    Dim checkTEMP As TemperatureSensor
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
         ' Uses the instance made in Form1_Load, so Load must run first.
         WenDu.checkTEMPer(NumericUpDown1.Value, "R")
