@@ -21,6 +21,27 @@ Public Class SensorTests
     End Sub
 
     <Fact>
+    Public Sub HumiditySensorGivesTemperatureHumidityAndDewPoint()
+        Setup(shtTemp:=6500, shtHum:=1000)
+        Dim s = Sensor()
+        Assert.Equal(25D, s.ReadTEMPsh10())
+        Assert.Equal(33.7D, s.ReadHUMsh10())
+        Assert.Equal(7.93, CDbl(s.DewPoint()), 2)
+    End Sub
+
+    <Fact>
+    Public Sub HumidityIsCorrectedByTemperatureAndKeptBetweenTenthAndHundred()
+        Setup(shtTemp:=7500, shtHum:=1000)
+        Dim s = Sensor()
+        s.ReadTEMPsh10()
+        Assert.Equal(34.6D, s.ReadHUMsh10())
+        Setup(shtTemp:=6500, shtHum:=3400)
+        Assert.Equal(100D, s.ReadHUMsh10())
+        Setup(shtTemp:=6500, shtHum:=0)
+        Assert.Equal(0.1D, s.ReadHUMsh10())
+    End Sub
+
+    <Fact>
     Public Sub TemperatureSensorReadsDegrees()
         Setup(marker88:=88, temp:=6400)
         Assert.Equal(25.0, Sensor().ReadTEMP("R"))
@@ -32,6 +53,16 @@ Public Class SensorTests
         Assert.Equal(-10.125, Sensor().ReadTEMP("R"))
         Setup(marker88:=88, temp:=6432, invert:=True)
         Assert.Equal(25.125, Sensor("T").ReadTEMP("T"))
+    End Sub
+
+    <Fact>
+    Public Sub DeviceTypeIsThreeAndEveryTenthReadChecksIt()
+        Setup()
+        Dim s = Sensor()
+        Assert.Equal(3, s.readType())
+        For i = 1 To 10
+            Assert.Equal(25D, s.ReadTEMPsh10())
+        Next
     End Sub
 
     <Fact>

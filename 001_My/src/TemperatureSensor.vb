@@ -160,7 +160,6 @@ Public Class TemperatureSensor
         SetClock(0)
         SDout(1)
         SetClock(1)
-        Call PulseClock()
         Addstr = Addstr & ReadDataIn()   '2
         Call PulseClock()
         Addstr = Addstr & ReadDataIn()

@@ -5,7 +5,9 @@ Public Class Form1
     ''' Bound to Button2, the read button, despite its name.
     ''' </summary>
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
-
+        LabTEMP.Text = WenDu.ReadTEMPsh10()
+        LabHUM.Text = WenDu.ReadHUMsh10()
+        LabDEW.Text = WenDu.DewPoint()
     End Sub
     Dim WenDu As TemperatureSensor
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
