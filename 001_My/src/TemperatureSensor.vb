@@ -394,7 +394,6 @@ Public Class TemperatureSensor
                 j = 100
 
             Else      ''如果读出来的特征数据不对
-                j = j + 1
                 If j = 100 Then
                     MsgBox("TEMPer Type err")
                     GoTo exitbb
