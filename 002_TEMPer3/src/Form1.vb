@@ -1,10 +1,7 @@
 Public Class Form1
 
   
-    ''' <summary>
-    ''' Bound to Button2, the read button, despite its name.
-    ''' </summary>
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         LabTEMP.Text = WenDu.ReadTEMPsh10()
         LabHUM.Text = WenDu.ReadHUMsh10()
         LabDEW.Text = WenDu.DewPoint()
