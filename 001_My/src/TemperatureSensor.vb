@@ -190,20 +190,18 @@ Public Class TemperatureSensor
         ' by 256 and the last 8 bits are added.
         If TH = "T" Then
             ss = Right(Addstr, 14)
-            BinL = Left(ss, 6)
-            BinH = Right(ss, 8)
+            BinH = Left(ss, 6)
+            BinL = Right(ss, 8)
         End If
         If TH = "H" Then
             ss = Right(Addstr, 12)
-            BinL = Left(ss, 4)
-            BinH = Right(ss, 8)
+            BinH = Left(ss, 4)
+            BinL = Right(ss, 8)
         End If
 
-        DL = Bin2Dec(BinL)
         DH = Bin2Dec(BinH)
-        Dim shtVal As Double
-        shtVal = DL * 256 + DH
-        ReadSHT = shtVal
+        DL = Bin2Dec(BinL)
+        ReadSHT = DH * 256 + DL
     End Function
 
 
