@@ -272,7 +272,6 @@ Public Class TemperatureSensor
     '1--------ReadEE
     Public Function ReadEE(ByVal EEadd As Byte) As Double
         If sp.IsOpen = False Then sp.Open()
-        Dim DataA As Double
         Call Start_IIC()
         Call writeX(&HA0)
         Call Delay(20)
@@ -307,8 +306,7 @@ Public Class TemperatureSensor
         strADl = strADl & ReadDataIn() '7
         Call PulseClock()
 
-        DataA = Bin2Dec(strADl)
-        ReadEE = DataA
+        ReadEE = Bin2Dec(strADl)
         Call Stop_IIC()
         sp.Close()
     End Function
@@ -513,7 +511,6 @@ exitbb:
         Call INT_system()
 
 
-        Dim DataA As Double
         Call Start_IIC()
         Call writeX(&HA0)
         Call Delay(10)
@@ -543,10 +540,9 @@ exitbb:
         Call PulseClock()
         strADl = strADl & ReadDataIn() '7
         Call PulseClock()
-        DataA = Bin2Dec(strADl)
+        ReadEEPROM = Bin2Dec(strADl)
         Call Stop_IIC()
         sp.Close()
-        ReadEEPROM = DataA
     End Function
 
     '3--------WriteEEPROM
@@ -806,8 +802,7 @@ exit01:
 
 
     Private Sub WriteP1P0(ByVal P0123 As Byte, ByVal dataS As String)
-        Dim s As String, datSs As String
-        datSs = ""
+        Dim s As String
         s = "0"
         If sp.IsOpen = False Then sp.Open()
         Call Start_IIC()
@@ -888,8 +883,7 @@ exit01:
             MsgBox("err2 ack by p1p0")
         End If
 
-        Dim AD0102 As Byte, Lin0102 As Integer
-        Lin0102 = Len(datSs)
+        Dim AD0102 As Byte
         ' Characters other than "1", and positions past the end of dataS, send 0; the
         ' seven-character string from ReadTEMP therefore ends in a 0 bit.
         For AD0102 = 1 To 8
